@@ -25,7 +25,7 @@ Public Class frmGeneracionRecibosOrdinarios
     End Function
 
     Private Sub cboCuota_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboCuota.SelectedIndexChanged
-        If cboCuota.SelectedIndex >= 0 Then SociosDeCuota()
+        SociosDeCuota()
     End Sub
 
     Private Sub btnGenerar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnGenerar.Click
