@@ -3,7 +3,7 @@ Imports ProcesosClienteTaltatecSocios
 Public Class PantallasTests
 
     Public Sub New()
-        Bd("delete from socios")
+        Bd("delete from movimientosrecibos; delete from recibos; delete from socios")
     End Sub
 
     <Fact>
