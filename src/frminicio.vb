@@ -237,11 +237,13 @@ Public Class frminicio
             tipo = _assembly.GetType(nombre_clase, False, True)
             Try
                 tipo.GetMethod(Ttagi(sender.tag, "SUB")).Invoke(Nothing, Nothing)
-                AppDomain.Unload(appDom)
                 tipo = Nothing
             Catch ex As Exception
-
+                Throw New System.Exception(ex.Message & vbNewLine & ex.StackTrace & ". En AccionClick", ex)
+            Finally
+                AppDomain.Unload(appDom)
             End Try
+            Exit Sub
         Else
             tipo = FindType(nombre_clase)
         End If

@@ -22,6 +22,19 @@ Public Class InicioTests
         Assert.Equal({"Socios", "Poner recibos pagados"}, f.tcFormularios.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
     End Sub
 
+    ' Run by an option whose ENS names this assembly file.
+    Public Shared Sub Ens()
+        Environment.SetEnvironmentVariable("ENS", "1")
+    End Sub
+
+    <Fact>
+    Public Sub Opciones_EjecutanElMetodoDeUnEnsamblado()
+        Dim f = Arranca()
+        CType(f.MainMenuStrip.Items(0), ToolStripMenuItem).DropDownItems(0).Tag = "CLASE=" & GetType(InicioTests).FullName & ";SUB=Ens;ENS=" & GetType(InicioTests).Assembly.Location
+        Menu(f, "Salir")
+        Assert.Equal("1", Environment.GetEnvironmentVariable("ENS"))
+    End Sub
+
     <Fact>
     Public Sub Pestanas_MuestranSuPantallaYSeQuitanAlCerrarla()
         Dim f = Arranca()
