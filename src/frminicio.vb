@@ -237,7 +237,6 @@ Public Class frminicio
             tipo = _assembly.GetType(nombre_clase, False, True)
             Try
                 tipo.GetMethod(Ttagi(sender.tag, "SUB")).Invoke(Nothing, Nothing)
-                tipo = Nothing
             Catch ex As Exception
                 Throw New System.Exception(ex.Message & vbNewLine & ex.StackTrace & ". En AccionClick", ex)
             Finally
