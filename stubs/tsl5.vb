@@ -1,7 +1,5 @@
 ' STAND-IN for the maker's own library tsl5, which no registry serves: only the members the client
 ' calls. Its sign-in only looks the configured login up in the usuarios table.
-Imports System.IO
-Imports System.Reflection
 
 Namespace tsl5.Datos
 
